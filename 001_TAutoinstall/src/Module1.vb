@@ -11,9 +11,10 @@ Module Module1
     Public doCarriers As Boolean = False 'Do carrier chooser or not.
     Public exited As Boolean
     ''' <summary>
-    ''' CodeBase directory; Autorun.exe and a new config.txt are looked up relative to it.
+    ''' The program's folder as a plain path, from the CodeBase URI; Autorun.exe and a new
+    ''' config.txt are looked up relative to it.
     ''' </summary>
-    Public appdir As String = System.IO.Path.GetDirectoryName([Assembly].GetExecutingAssembly().GetName().CodeBase)
+    Public appdir As String = System.IO.Path.GetDirectoryName(New Uri([Assembly].GetExecutingAssembly().GetName().CodeBase).LocalPath)
 
     Friend WithEvents form1 As New Form
     Friend WithEvents listview1 As New ListView
@@ -92,9 +93,9 @@ Module Module1
             Call createMenu()
             form1.ControlBox = False
             ' SystemParametersInfo fills a fixed 129-byte buffer, so the decoded string carries
-            ' padding characters; Chr(0) and Chr(8) are stripped so Select Case can match exact
-            ' OEM names.
-            Dim myOInfo As String = MyDevice.Device_OemInfo.Replace(Chr(0), "").Replace(Chr(8), "")
+            ' padding characters; Chr(0), Chr(8) and the U+FFFD that the odd last byte decodes to
+            ' are stripped so Select Case can match exact OEM names.
+            Dim myOInfo As String = MyDevice.Device_OemInfo.Replace(Chr(0), "").Replace(Chr(8), "").Replace(ChrW(&HFFFD), "")
             Select Case myOInfo
                 Case "TITA100"
                     ' Blocks the UI thread for 5000 ms before the form is shown.
