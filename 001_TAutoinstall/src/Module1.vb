@@ -256,9 +256,6 @@ Module Module1
 
     'read the cabs of a directory given on the command line
     Public Sub readcabs(ByVal dir As String)
-        'start clean, with an empty listview
-        listview1.Items.Clear()
-
         'add the cabs of this directory
         Try
             ' A directory that can't be listed is skipped silently.
@@ -305,6 +302,7 @@ Module Module1
                 ' instead of text, RST reset lines and EXEC lines for tautoinstall.exe are
                 ' dropped, and every other line is kept in order. Install appends a single RST:
                 ' Reset at the end.
+                configtxt = ""
                 Dim readit As New IO.StreamReader(configfile)
                 While Not readit.EndOfStream
                     Dim q As String = readit.ReadLine
@@ -392,7 +390,8 @@ Module Module1
 
             For Each i As ListViewItem In listview1.Items
                 If i.Checked Then
-                    Dim fullname As String = i.Tag
+                    ' Mono lists "\Windows\/a.cab" where the device lists "\Windows\a.cab".
+                    Dim fullname As String = CStr(i.Tag).Replace("\/", "\")
                     Dim filename As String = IO.Path.GetFileName(fullname)
 
                     ' Removing the file name leaves the folder, compared case-insensitively. A cab

@@ -15,6 +15,7 @@ Public Class Module1Tests
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Private ReadOnly configPath As String = Path.Combine(folder, "config.txt")
     Private ReadOnly deviceFiles As New List(Of String)
+    Private ReadOnly deviceFolders As New List(Of String)
 
     Public Sub New()
         Environment.SetEnvironmentVariable("OEMINFO", "PA10A1")
@@ -24,19 +25,28 @@ Public Class Module1Tests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each name As String In deviceFiles
-            File.Delete(name)
-        Next
         If savedConfig Is Nothing Then
             Registry.LocalMachine.OpenSubKey("COMM", True).DeleteValue("AutoRunCFG")
         Else
             Registry.SetValue(Comm, "AutoRunCFG", savedConfig)
         End If
+        For Each name As String In deviceFiles
+            File.Delete(name)
+        Next
+        For Each name As String In deviceFolders.OrderByDescending(Function(f) f.Length)
+            Directory.Delete(name)
+        Next
         Directory.Delete(folder, True)
     End Sub
 
     ' Puts an empty file into one of the device's folders for this test only.
     Private Sub PutOnDevice(ByVal name As String)
+        Dim folderOnDevice As String = Path.GetDirectoryName(name)
+        Do Until Directory.Exists(folderOnDevice)
+            deviceFolders.Add(folderOnDevice)
+            folderOnDevice = Path.GetDirectoryName(folderOnDevice)
+        Loop
+        Directory.CreateDirectory(Path.GetDirectoryName(name))
         File.WriteAllText(name, "")
         deviceFiles.Add(name)
     End Sub
@@ -80,15 +90,18 @@ Public Class Module1Tests
     Public Sub InstallWritesTheConfigStartsAutorunAndRemovesTheStartupLink()
         PutOnDevice("/Windows/startup/tautoinstall.lnk")
         PutOnDevice("/Windows/t7.cab")
+        PutOnDevice("/Storage Card/t7card.cab")
         Dim autorunLog As String = Path.Combine(appdir, "Autorun.log")
         Dim starts As Integer = If(File.Exists(autorunLog), File.ReadAllLines(autorunLog).Length, 0)
         RunMain(Sub()
                     Item("t7.cab").Checked = True
+                    Item("t7card.cab").Checked = True
                     InstallMenu.PerformClick()
                 End Sub)
         Assert.True(form1.IsDisposed)
-        Assert.Contains("CAB: \Windows\t7.cab", File.ReadAllLines(configPath))
-        Assert.Equal("RST: Reset", File.ReadAllLines(configPath).Last())
+        Assert.Equal({"HIDE:Disabled", "CAB: \Windows\t7.cab",
+                      "CPY1:\Storage Card\t7card.cab", "CPY2:\Windows\t7card.cab", "CAB: \Windows\t7card.cab",
+                      "RST: Reset"}, File.ReadAllLines(configPath))
         Assert.False(File.Exists("/Windows/startup/tautoinstall.lnk"))
         Dim waited As Integer = 0
         Do Until File.Exists(autorunLog) AndAlso File.ReadAllLines(autorunLog).Length > starts Or waited > 50
@@ -96,5 +109,78 @@ Public Class Module1Tests
             waited += 1
         Loop
         Assert.Equal(starts + 1, File.ReadAllLines(autorunLog).Length)
+    End Sub
+
+    <Fact>
+    Public Sub DeviceFoldersAreListedAndTheMissingCardItemRescans()
+        Assert.False(Directory.Exists("/Storage Card"))
+        Dim cabs() As String = {"/Windows/t2.cab", "/Storage Card/Boot/t2boot.cab", "/Storage Card/t2card.cab",
+                                "/Extended_ROM/t2rom.cab", "/Extended_ROM2/t2rom2.cab", "/Extended ROM/t2rom3.cab"}
+        RunMain(Sub()
+                    Assert.Same(StorageNotFound, listview1.Items(0))
+                    Assert.Equal(Color.Red, StorageNotFound.ForeColor)
+                    For Each cab As String In cabs
+                        PutOnDevice(cab)
+                    Next
+                    StorageNotFound.Selected = True
+                    Assert.DoesNotContain(StorageNotFound, listview1.Items.Cast(Of ListViewItem))
+                    For Each cab As String In cabs
+                        Assert.Equal(Path.GetDirectoryName(cab).Replace("/", "\") & "\", Item(Path.GetFileName(cab)).SubItems(1).Text)
+                    Next
+                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CabsOfAllFoldersGivenOnTheCommandLineAreListed()
+        Dim one As String = Path.Combine(folder, "d1")
+        Dim two As String = Path.Combine(folder, "d2")
+        Directory.CreateDirectory(one)
+        Directory.CreateDirectory(two)
+        File.WriteAllText(Path.Combine(one, "one.cab"), "")
+        File.WriteAllText(Path.Combine(two, "two.cab"), "")
+        RunMain(Sub()
+                    Assert.Equal(one, Item("one.cab").SubItems(1).Text)
+                    Assert.Equal(two, Item("two.cab").SubItems(1).Text)
+                    Assert.Equal(2, listview1.Items.Count)
+                End Sub, one, """" & two & """")
+    End Sub
+
+    <Fact>
+    Public Sub ConfigCabLinesBecomeItemsAndOnlyOtherLinesAreKept()
+        File.WriteAllLines(configPath, {"CAB: \Windows\old.cab", "RST: Reset", "EXEC: \Windows\tautoinstall.exe", "HIDE:Disabled"})
+        RunMain(Sub()
+                    Assert.Equal(Color.SkyBlue, Item("old.cab").BackColor)
+                    Assert.Equal("\Windows\old.cab", Item("old.cab").Tag)
+                    Assert.Equal("HIDE:Disabled" & vbNewLine, configtxt)
+                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheChosenCarrierIsInstalledFirst()
+        PutOnDevice("/Windows/x.cpack")
+        PutOnDevice("/Windows/y.cpack")
+        RunMain(Sub()
+                    Assert.Equal("Choose Your Carrier", carrierlist.Items(0))
+                    Assert.Equal({"x", "y"}, carrierlist.Items.Cast(Of String).Skip(1).OrderBy(Function(name) name))
+                    carrierlist.SelectedItem = "y"
+                    InstallMenu.PerformClick()
+                End Sub)
+        Assert.Equal({"HIDE:Disabled", "CAB: \Windows\y.cpack", "RST: Reset"}, File.ReadAllLines(configPath))
+    End Sub
+
+    <Fact>
+    Public Sub OptionsSelectAllNoneAndRefreshKeepConfigLinesOnce()
+        PutOnDevice("/Windows/t8.cab")
+        PutOnDevice("/Windows/t8b.cab")
+        RunMain(Sub()
+                    CheckAll.PerformClick()
+                    Assert.All(listview1.Items.Cast(Of ListViewItem), Sub(i) Assert.True(i.Checked))
+                    unCheckAll.PerformClick()
+                    Assert.All(listview1.Items.Cast(Of ListViewItem), Sub(i) Assert.False(i.Checked))
+                    refreshMenu.PerformClick()
+                    Assert.Equal(1, listview1.Items.Cast(Of ListViewItem).Count(Function(i) i.Text = "t8.cab"))
+                    InstallMenu.PerformClick()
+                End Sub)
+        Assert.Equal({"HIDE:Disabled", "RST: Reset"}, File.ReadAllLines(configPath))
     End Sub
 End Class
