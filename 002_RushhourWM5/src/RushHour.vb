@@ -306,7 +306,7 @@ Public Class RushHour
                     ' Only solved boards are written, one per line: number, Won, a moves field,
                     ' date/time and solving seconds, ending with " #". Won prints as "True", which
                     ' ReadScore compares case-insensitively.
-                    allGamesText = game(i).Nr & ", " & game(i).Won & ", " & "0" & ", " & game(i).wonDateTime & ", " & game(i).wonTime & " #"
+                    allGamesText = i & ", " & game(i).Won & ", " & "0" & ", " & game(i).wonDateTime & ", " & game(i).wonTime & " #"
                     outFile.WriteLine(allGamesText)
                 End If
             Next i
@@ -1155,6 +1155,9 @@ Public Class RushHour
     Private Sub form1_Mousedown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
         mouse = True
         carNr = -1
+        ' A press that no move follows must not replay the last drag in MouseUp.
+        dragX = 0
+        dragY = 0
         deselectAllCars()
         recalcMinMax()
         ' mouse was set just above, so freePath() returns False here and the test reduces to the
@@ -1224,6 +1227,7 @@ Public Class RushHour
     End Sub
 
     Private Sub form1_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseMove
+        If e.Button = MouseButtons.None Then Exit Sub
         dragX = 0
         dragY = 0
         mouse = True
