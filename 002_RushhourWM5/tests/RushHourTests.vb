@@ -18,7 +18,6 @@ End Class
 Public Class RushHourTests
     Implements IDisposable
 
-    Private Const ScoreHeader As String = "version : 4.4" & vbLf & "Scores:" & vbLf & "#, Done, Moves, DateTime, Score" & vbLf
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Private ReadOnly startFolder As String = Environment.CurrentDirectory
     Private form As New TestBoard
@@ -45,6 +44,20 @@ Public Class RushHourTests
     Private Function Box() As Integer
         Return Int(form.Bounds.Width / 7)
     End Function
+
+    ' The pixel edges of a column and a row in portrait, from X0 = 10 and Y0 = 0.86 square.
+    Private Function ColumnX(ByVal column As Integer) As Integer
+        Return 10 + column * Box()
+    End Function
+
+    Private Function RowY(ByVal row As Integer) As Integer
+        Return Int(Box() * 0.86) + row * Box()
+    End Function
+
+    ' Writes a score file of the given version with the given records.
+    Private Sub WriteScores(ByVal version As String, ByVal ParamArray records() As String)
+        File.WriteAllLines(RushHour.scoreFile, {"version : " & version, "Scores:", "#, Done, Moves, DateTime, Score"}.Concat(records).Concat({"END OF FILE"}))
+    End Sub
 
     Private Function Car(ByVal type As Char) As RushHour.RHcar
         Return form.car.Take(form.amount).Single(Function(c) c.type = type)
@@ -73,9 +86,8 @@ Public Class RushHourTests
         Assert.Equal(8, form.amount)
         Dim red As RushHour.RHcar = form.car(form.redCarNr)
         Assert.Equal("X"c, red.type)
-        ' Column 1 of row 2, from X0 = 10 and Y0 = 0.86 square.
-        Assert.Equal(10 + 1 * Box(), red.xPos)
-        Assert.Equal(Int(Box() * 0.86) + 2 * Box(), red.yPos)
+        Assert.Equal(ColumnX(1), red.xPos)
+        Assert.Equal(RowY(2), red.yPos)
         Assert.Equal("Beginner", form.game(0).levelDesc)
     End Sub
 
@@ -100,16 +112,16 @@ Public Class RushHourTests
         Assert.Equal(start, Car("X"c).xPos)
         ' Car A, at column 0 of row 0, is stopped by car O at column 5.
         Drag("A"c, 5)
-        Assert.Equal(10 + 3 * Box(), Car("A"c).xPos)
+        Assert.Equal(ColumnX(3), Car("A"c).xPos)
         Dim hover As Integer = Car("A"c).xPos + Box() \ 2
         form.Pointer(MouseButtons.None, hover, Car("A"c).yPos + 5, hover - 2 * Box(), Car("A"c).yPos + 5)
-        Assert.Equal(10 + 3 * Box(), Car("A"c).xPos)
+        Assert.Equal(ColumnX(3), Car("A"c).xPos)
         ' Car Q, at row 1 of column 3, released 0.7 square further down.
         Drag("Q"c, 0.7)
-        Assert.Equal(Int(Box() * 0.86) + 2 * Box(), Car("Q"c).yPos)
+        Assert.Equal(RowY(2), Car("Q"c).yPos)
         ' A tap on an empty square moves nothing.
-        Dim emptyX As Integer = 10 + 5 * Box() + Box() \ 2
-        Dim emptyY As Integer = Int(Box() * 0.86) + 5 * Box() + Box() \ 2
+        Dim emptyX As Integer = ColumnX(5) + Box() \ 2
+        Dim emptyY As Integer = RowY(5) + Box() \ 2
         Dim before() As Point = Positions()
         form.Pointer(MouseButtons.Left, emptyX, emptyY, emptyX, emptyY)
         Assert.Equal(before, Positions())
@@ -117,7 +129,7 @@ Public Class RushHourTests
 
     <Fact>
     Public Sub SolvingABoardKeepsItsWinInTheScoreFile()
-        File.WriteAllText(RushHour.scoreFile, ScoreHeader & "1, True, 0, 2026Dec15 - 22:00, 20 #" & vbLf & "END OF FILE" & vbLf)
+        WriteScores("4.4", "1, True, 0, 2026Dec15 - 22:00, 20 #")
         ShowBoard()
         For Each move As String In {"A1", "P-1", "B-1", "C-3", "O3", "R-2", "Q2"}
             Assert.False(form.game(0).Won)
@@ -140,7 +152,7 @@ Public Class RushHourTests
 
     <Fact>
     Public Sub ScoreFileOfAnotherVersionIsDeleted()
-        File.WriteAllText(RushHour.scoreFile, ScoreHeader.Replace("4.4", "4.3") & "1, True, 0, 2026Dec15 - 22:00, 20 #" & vbLf & "END OF FILE" & vbLf)
+        WriteScores("4.3", "1, True, 0, 2026Dec15 - 22:00, 20 #")
         ShowBoard()
         Assert.False(File.Exists(RushHour.scoreFile))
         Assert.False(form.game(1).Won)
@@ -148,8 +160,7 @@ Public Class RushHourTests
 
     <Fact>
     Public Sub ScoreAveragesTheSolvedBoards()
-        File.WriteAllText(RushHour.scoreFile, ScoreHeader & "1, True, 0, 2026Dec15 - 22:00, 30 #" & vbLf &
-                          "45, True, 0, 2026Dec15 - 22:05, 45 #" & vbLf & "END OF FILE" & vbLf)
+        WriteScores("4.4", "1, True, 0, 2026Dec15 - 22:00, 30 #", "45, True, 0, 2026Dec15 - 22:05, 45 #")
         ShowBoard()
         Assert.Equal(37, form.score("s"))
         Assert.Equal(2, form.score("g"))
