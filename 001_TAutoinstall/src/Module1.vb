@@ -248,7 +248,9 @@ Module Module1
         'if we clicked on the "SD Not Found. Click to retry." item
         If listview1.SelectedIndices.Count > 0 AndAlso listview1.Items.Item(listview1.SelectedIndices(0)) Is StorageNotFound Then
             ' loadlist only appends, so the list is cleared first; this also removes the shared
-            ' marker item so it can be inserted again.
+            ' marker item so it can be inserted again, unselected so that the next click on it
+            ' selects it anew.
+            StorageNotFound.Selected = False
             listview1.Items.Clear()
             loadlist()
         End If
@@ -301,8 +303,8 @@ Module Module1
                 ' Rebuilds configtxt from the file: CAB lines become highlighted list items
                 ' instead of text, RST reset lines and EXEC lines for tautoinstall.exe are
                 ' dropped, and every other line is kept in order. Install appends a single RST:
-                ' Reset at the end.
-                configtxt = ""
+                ' Reset at the end. A file still empty is a new one whose lines wait in configtxt.
+                If New IO.FileInfo(configfile).Length > 0 Then configtxt = ""
                 Dim readit As New IO.StreamReader(configfile)
                 While Not readit.EndOfStream
                     Dim q As String = readit.ReadLine

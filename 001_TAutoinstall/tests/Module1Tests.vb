@@ -119,6 +119,8 @@ Public Class Module1Tests
         RunMain(Sub()
                     Assert.Same(StorageNotFound, listview1.Items(0))
                     Assert.Equal(Color.Red, StorageNotFound.ForeColor)
+                    StorageNotFound.Selected = True
+                    Assert.Same(StorageNotFound, listview1.Items(0))
                     For Each cab As String In cabs
                         PutOnDevice(cab)
                     Next
@@ -182,5 +184,17 @@ Public Class Module1Tests
                     InstallMenu.PerformClick()
                 End Sub)
         Assert.Equal({"HIDE:Disabled", "RST: Reset"}, File.ReadAllLines(configPath))
+    End Sub
+
+    <Fact>
+    Public Sub RefreshKeepsTheLinesOfANewConfig()
+        File.WriteAllText(configPath, "")
+        RunMain(Sub()
+                    ' As Yes to the new config prompt leaves it: an empty file, its lines in configtxt.
+                    configtxt = "HIDE:Disabled" & vbNewLine & "LOCK:Disabled" & vbNewLine
+                    refreshMenu.PerformClick()
+                    InstallMenu.PerformClick()
+                End Sub)
+        Assert.Equal({"HIDE:Disabled", "LOCK:Disabled", "RST: Reset"}, File.ReadAllLines(configPath))
     End Sub
 End Class
