@@ -1471,7 +1471,8 @@ Public Class RushHour
             reDrawCar = False
         End If
 
-        If freePath() And Not mouse Then ' slide red car out of board
+        ' The xPos test lets the win run once, while the car is still on the board.
+        If freePath() And car(redCarNr).xPos < 6 * boxsize + X0 And Not mouse Then ' slide red car out of board
             k = car(redCarNr).xPos
             ' Moves the red car one pixel per step until it is past the right edge, blanking up to
             ' three squares under it, enough for a length-3 car.
@@ -1574,6 +1575,9 @@ Public Class RushHour
             If File.Exists(scoreFile) Then File.Delete(scoreFile)
             Game_Selection.Value = 1
             CardSet_Selection.Value = 1
+        Else
+            reDrawBoard = True
+            Me.Invalidate()
         End If
 
     End Sub
@@ -1629,5 +1633,7 @@ Public Class RushHour
     Private Sub MenuItem10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem10.Click
         ' Shows the board number 1-based; set 2, game 3 is board 43.
         MsgBox("average score: " & score("s") & " sec." & nl & nl & "games completed: " & score("g") & nl & "used time: " & score("t") & " sec." & nl & nl & "this game (" & Int((CardSet_Selection.Value - 1) * 40) + Int(Game_Selection.Value) & "): " & game(Int((CardSet_Selection.Value - 1) * 40) + Int(Game_Selection.Value) - 1).wonTime & " sec.")
+        reDrawBoard = True
+        Me.Invalidate()
     End Sub
 End Class

@@ -140,6 +140,12 @@ Public Class RushHourTests
         Assert.NotEmpty(won.wonDateTime)
         Assert.True(IsNumeric(won.wonTime))
         Assert.Equal(" " & Int((Val(won.wonTime) + 20) / 2) & " sec", form.MenuItem10.Text)
+        ' A later tap and repaint do not win the board again.
+        Dim written() As String = File.ReadAllLines(RushHour.scoreFile)
+        Threading.Thread.Sleep(50)
+        form.Pointer(MouseButtons.Left, ColumnX(0) + 5, RowY(5) + 5, ColumnX(0) + 5, RowY(5) + 5)
+        Assert.Equal(won.wonTime, form.game(0).wonTime)
+        Assert.Equal(written, File.ReadAllLines(RushHour.scoreFile))
 
         form.Dispose()
         form = New TestBoard
