@@ -304,8 +304,8 @@ Module Module1
                 ' instead of text, RST reset lines and EXEC lines for tautoinstall.exe are
                 ' dropped, and every other line is kept in order. Install appends a single RST:
                 ' Reset at the end. A file still empty is a new one whose lines wait in configtxt.
-                If New IO.FileInfo(configfile).Length > 0 Then configtxt = ""
                 Dim readit As New IO.StreamReader(configfile)
+                If Not readit.EndOfStream Then configtxt = ""
                 While Not readit.EndOfStream
                     Dim q As String = readit.ReadLine
                     If Not q Is Nothing Then
