@@ -73,6 +73,22 @@ Public Class Module1Tests
         If failure IsNot Nothing Then failure.Throw()
     End Sub
 
+    ' The lines in Autorun.log, one for each start of the Autorun.exe stand-in.
+    Private Function AutorunStarts() As Integer
+        Dim autorunLog As String = Path.Combine(appdir, "Autorun.log")
+        Return If(File.Exists(autorunLog), File.ReadAllLines(autorunLog).Length, 0)
+    End Function
+
+    ' Autorun.exe writes its line a little after Install returns; waits for it, so that no test
+    ' counts the line of another one's start.
+    Private Sub WaitForAutorun(ByVal starts As Integer)
+        Dim waited As Integer = 0
+        Do Until AutorunStarts() > starts Or waited > 50
+            Threading.Thread.Sleep(100)
+            waited += 1
+        Loop
+    End Sub
+
     Private Function Item(ByVal text As String) As ListViewItem
         Return listview1.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = text)
     End Function
@@ -91,8 +107,7 @@ Public Class Module1Tests
         PutOnDevice("/Windows/startup/tautoinstall.lnk")
         PutOnDevice("/Windows/t7.cab")
         PutOnDevice("/Storage Card/t7card.cab")
-        Dim autorunLog As String = Path.Combine(appdir, "Autorun.log")
-        Dim starts As Integer = If(File.Exists(autorunLog), File.ReadAllLines(autorunLog).Length, 0)
+        Dim starts As Integer = AutorunStarts()
         RunMain(Sub()
                     Item("t7.cab").Checked = True
                     Item("t7card.cab").Checked = True
@@ -103,12 +118,8 @@ Public Class Module1Tests
                       "CPY1:\Storage Card\t7card.cab", "CPY2:\Windows\t7card.cab", "CAB: \Windows\t7card.cab",
                       "RST: Reset"}, File.ReadAllLines(configPath))
         Assert.False(File.Exists("/Windows/startup/tautoinstall.lnk"))
-        Dim waited As Integer = 0
-        Do Until File.Exists(autorunLog) AndAlso File.ReadAllLines(autorunLog).Length > starts Or waited > 50
-            Threading.Thread.Sleep(100)
-            waited += 1
-        Loop
-        Assert.Equal(starts + 1, File.ReadAllLines(autorunLog).Length)
+        WaitForAutorun(starts)
+        Assert.Equal(starts + 1, AutorunStarts())
     End Sub
 
     <Fact>
@@ -161,12 +172,14 @@ Public Class Module1Tests
     Public Sub TheChosenCarrierIsInstalledFirst()
         PutOnDevice("/Windows/x.cpack")
         PutOnDevice("/Windows/y.cpack")
+        Dim starts As Integer = AutorunStarts()
         RunMain(Sub()
                     Assert.Equal("Choose Your Carrier", carrierlist.Items(0))
                     Assert.Equal({"x", "y"}, carrierlist.Items.Cast(Of String).Skip(1).OrderBy(Function(name) name))
                     carrierlist.SelectedItem = "y"
                     InstallMenu.PerformClick()
                 End Sub)
+        WaitForAutorun(starts)
         Assert.Equal({"HIDE:Disabled", "CAB: \Windows\y.cpack", "RST: Reset"}, File.ReadAllLines(configPath))
     End Sub
 
@@ -174,6 +187,7 @@ Public Class Module1Tests
     Public Sub OptionsSelectAllNoneAndRefreshKeepConfigLinesOnce()
         PutOnDevice("/Windows/t8.cab")
         PutOnDevice("/Windows/t8b.cab")
+        Dim starts As Integer = AutorunStarts()
         RunMain(Sub()
                     CheckAll.PerformClick()
                     Assert.All(listview1.Items.Cast(Of ListViewItem), Sub(i) Assert.True(i.Checked))
@@ -183,18 +197,21 @@ Public Class Module1Tests
                     Assert.Equal(1, listview1.Items.Cast(Of ListViewItem).Count(Function(i) i.Text = "t8.cab"))
                     InstallMenu.PerformClick()
                 End Sub)
+        WaitForAutorun(starts)
         Assert.Equal({"HIDE:Disabled", "RST: Reset"}, File.ReadAllLines(configPath))
     End Sub
 
     <Fact>
     Public Sub RefreshKeepsTheLinesOfANewConfig()
         File.WriteAllText(configPath, "")
+        Dim starts As Integer = AutorunStarts()
         RunMain(Sub()
                     ' As Yes to the new config prompt leaves it: an empty file, its lines in configtxt.
                     configtxt = "HIDE:Disabled" & vbNewLine & "LOCK:Disabled" & vbNewLine
                     refreshMenu.PerformClick()
                     InstallMenu.PerformClick()
                 End Sub)
+        WaitForAutorun(starts)
         Assert.Equal({"HIDE:Disabled", "LOCK:Disabled", "RST: Reset"}, File.ReadAllLines(configPath))
     End Sub
 End Class
