@@ -30,7 +30,7 @@ Module Module1
     Friend WithEvents StorageNotFound As New ListViewItem
 
     <DllImport("coredll", EntryPoint:="Sleep", ExactSpelling:=True, CharSet:=CharSet.Ansi, setLastError:=True)> _
-    Private Sub sapiSleep(ByVal dwMilliseconds As Long)
+    Private Sub sapiSleep(ByVal dwMilliseconds As Integer)
     End Sub
 
     ''' <summary>
@@ -279,6 +279,7 @@ Module Module1
         'if no config file is known, we offer to make a new one
         'if we don't create a new config file, then just exit now
 
+        Dim readit As IO.StreamReader = Nothing
         Try
             ' Registry.GetValue gives Nothing when the COMM key is absent, and Nothing = "" is
             ' True in VB, so a missing key also reaches this prompt.
@@ -304,17 +305,16 @@ Module Module1
                 ' instead of text, RST reset lines and EXEC lines for tautoinstall.exe are
                 ' dropped, and every other line is kept in order. Install appends a single RST:
                 ' Reset at the end. A file still empty is a new one whose lines wait in configtxt.
-                Dim readit As New IO.StreamReader(configfile)
+                readit = New IO.StreamReader(configfile)
                 If Not readit.EndOfStream Then configtxt = ""
                 While Not readit.EndOfStream
                     Dim q As String = readit.ReadLine
                     If Not q Is Nothing Then
-                        If q.StartsWith("CAB:") Then
+                        If q.StartsWith("CAB:") And q.Contains("\") Then
                             Dim item As ListViewItem = New ListViewItem
                             ' The path starts at the first backslash, e.g. "CAB: \Windows\a.cab"
                             ' gives Text "a.cab" and Tag "\Windows\a.cab". A CAB: line with no
-                            ' backslash makes IndexOf return -1, Substring throws, and control
-                            ' goes to the Catch below.
+                            ' backslash has no path and is kept as it is, like other lines.
                             item.Text = IO.Path.GetFileName(q.Substring(q.IndexOf("\")).Trim)
                             item.Tag = q.Substring(q.IndexOf("\")).Trim
                             item.BackColor = Color.SkyBlue
@@ -322,7 +322,7 @@ Module Module1
                         ElseIf q.ToLower.Trim = "rst: reset" Or q.ToLower.Trim = "rst:reset" Then
                             'do nothing
                         ElseIf q.StartsWith("EXEC:") Then
-                            If q.Substring(q.IndexOf("\")).ToLower.EndsWith("tautoinstall.exe") Then
+                            If q.ToLower.EndsWith("tautoinstall.exe") Then
                                 'do nothing
                             Else
                                 configtxt = configtxt & q & vbNewLine
@@ -336,6 +336,7 @@ Module Module1
             End If
         Catch ex As Exception
             'if we get to this doorway, then the config file could not be read.
+            If Not readit Is Nothing Then readit.Close()
 
             Select Case MsgBox("Config file (" & configfile & ") for autorun.exe was not found." & vbNewLine & "Create a new config file where it should be?" & vbNewLine & "Choose 'No' to exit autoinstall.", MsgBoxStyle.YesNo)
                     'DialogResults.Yes or .No
@@ -391,7 +392,8 @@ Module Module1
             End If
 
             For Each i As ListViewItem In listview1.Items
-                If i.Checked Then
+                ' The red marker item of a missing storage card is no cab.
+                If i.Checked And Not i Is StorageNotFound Then
                     ' Mono lists "\Windows\/a.cab" where the device lists "\Windows\a.cab".
                     Dim fullname As String = CStr(i.Tag).Replace("\/", "\")
                     Dim filename As String = IO.Path.GetFileName(fullname)

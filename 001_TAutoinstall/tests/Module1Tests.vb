@@ -160,11 +160,12 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub ConfigCabLinesBecomeItemsAndOnlyOtherLinesAreKept()
-        File.WriteAllLines(configPath, {"CAB: \Windows\old.cab", "RST: Reset", "EXEC: \Windows\tautoinstall.exe", "HIDE:Disabled"})
+        File.WriteAllLines(configPath, {"CAB: \Windows\old.cab", "RST: Reset", "EXEC: \Windows\tautoinstall.exe", "HIDE:Disabled",
+                                        "CAB:nopath.cab", "EXEC:nopath.exe"})
         RunMain(Sub()
                     Assert.Equal(Color.SkyBlue, Item("old.cab").BackColor)
                     Assert.Equal("\Windows\old.cab", Item("old.cab").Tag)
-                    Assert.Equal("HIDE:Disabled" & vbNewLine, configtxt)
+                    Assert.Equal("HIDE:Disabled" & vbNewLine & "CAB:nopath.cab" & vbNewLine & "EXEC:nopath.exe" & vbNewLine, configtxt)
                 End Sub)
     End Sub
 
@@ -195,10 +196,14 @@ Public Class Module1Tests
                     Assert.All(listview1.Items.Cast(Of ListViewItem), Sub(i) Assert.False(i.Checked))
                     refreshMenu.PerformClick()
                     Assert.Equal(1, listview1.Items.Cast(Of ListViewItem).Count(Function(i) i.Text = "t8.cab"))
+                    ' With no storage card, Select All ticks its red item too.
+                    Assert.Same(StorageNotFound, listview1.Items(0))
+                    CheckAll.PerformClick()
                     InstallMenu.PerformClick()
                 End Sub)
         WaitForAutorun(starts)
-        Assert.Equal({"HIDE:Disabled", "RST: Reset"}, File.ReadAllLines(configPath))
+        Assert.Equal({"CAB: \Windows\t8.cab", "CAB: \Windows\t8b.cab", "HIDE:Disabled", "RST: Reset"},
+                     File.ReadAllLines(configPath).OrderBy(Function(line) line, StringComparer.Ordinal))
     End Sub
 
     <Fact>

@@ -9,7 +9,7 @@
 
 #define SPI_GETOEMINFO 258
 
-void Sleep(int64_t milliseconds)
+void Sleep(uint32_t milliseconds)
 {
     struct timespec wait = { milliseconds / 1000, (milliseconds % 1000) * 1000000L };
     nanosleep(&wait, NULL);
