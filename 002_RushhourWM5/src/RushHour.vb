@@ -1192,7 +1192,7 @@ Public Class RushHour
                         ' For an on-grid position the division gives a whole number n, and n -
                         ' 0.4999 rounds back to n.
                         prevCarA = (prevCarX - X0) / boxsize - 0.4999
-                        prevCarB = (prevCarY - X0) / boxsize - 0.4999
+                        prevCarB = (prevCarY - Y0) / boxsize - 0.4999
 
                     End If
                 Else
@@ -1228,14 +1228,14 @@ Public Class RushHour
 
     Private Sub form1_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseMove
         If e.Button = MouseButtons.None Then Exit Sub
-        dragX = 0
-        dragY = 0
         mouse = True
         ' Leaving the board ends the drag as if the button were released, snapping the car to a
-        ' square.
+        ' square by the drag of the last move.
         If (e.X > X0 + 6 * boxsize) Or (e.X < X0) Or (e.Y > Y0 + 6 * boxsize) Or (e.Y < Y0) Then
             form1_MouseUp(sender, e)
         End If
+        dragX = 0
+        dragY = 0
         If carNr <> -1 Then
             If car(carNr).dir = 2 Then
 
@@ -1345,8 +1345,9 @@ Public Class RushHour
         deselectAllCars()
         ' Limits are recomputed after the snap, from the map of the last checkMap call.
         recalcMinMax()
-        ' Clearing mouse lets Paint test the exit path and run the exit animation.
+        ' Clearing mouse lets Paint test the exit path and run the exit animation; the drag ends.
         mouse = False
+        carNr = -1
     End Sub
 
     Function freePath() As Boolean
