@@ -105,17 +105,17 @@ Public Class Module1Tests
     <Fact>
     Public Sub InstallWritesTheConfigStartsAutorunAndRemovesTheStartupLink()
         PutOnDevice("/Windows/startup/tautoinstall.lnk")
-        PutOnDevice("/Windows/t7.cab")
-        PutOnDevice("/Storage Card/t7card.cab")
+        PutOnDevice("/Windows/a.cab")
+        PutOnDevice("/Storage Card/card.cab")
         Dim starts As Integer = AutorunStarts()
         RunMain(Sub()
-                    Item("t7.cab").Checked = True
-                    Item("t7card.cab").Checked = True
+                    Item("a.cab").Checked = True
+                    Item("card.cab").Checked = True
                     InstallMenu.PerformClick()
                 End Sub)
         Assert.True(form1.IsDisposed)
-        Assert.Equal({"HIDE:Disabled", "CAB: \Windows\t7.cab",
-                      "CPY1:\Storage Card\t7card.cab", "CPY2:\Windows\t7card.cab", "CAB: \Windows\t7card.cab",
+        Assert.Equal({"HIDE:Disabled", "CAB: \Windows\a.cab",
+                      "CPY1:\Storage Card\card.cab", "CPY2:\Windows\card.cab", "CAB: \Windows\card.cab",
                       "RST: Reset"}, File.ReadAllLines(configPath))
         Assert.False(File.Exists("/Windows/startup/tautoinstall.lnk"))
         WaitForAutorun(starts)
@@ -125,8 +125,8 @@ Public Class Module1Tests
     <Fact>
     Public Sub DeviceFoldersAreListedAndTheMissingCardItemRescans()
         Assert.False(Directory.Exists("/Storage Card"))
-        Dim cabs() As String = {"/Windows/t2.cab", "/Storage Card/Boot/t2boot.cab", "/Storage Card/t2card.cab",
-                                "/Extended_ROM/t2rom.cab", "/Extended_ROM2/t2rom2.cab", "/Extended ROM/t2rom3.cab"}
+        Dim cabs() As String = {"/Windows/a.cab", "/Storage Card/Boot/boot.cab", "/Storage Card/card.cab",
+                                "/Extended_ROM/rom.cab", "/Extended_ROM2/rom2.cab", "/Extended ROM/rom3.cab"}
         RunMain(Sub()
                     Assert.Same(StorageNotFound, listview1.Items(0))
                     Assert.Equal(Color.Red, StorageNotFound.ForeColor)
@@ -186,8 +186,8 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub OptionsSelectAllNoneAndRefreshKeepConfigLinesOnce()
-        PutOnDevice("/Windows/t8.cab")
-        PutOnDevice("/Windows/t8b.cab")
+        PutOnDevice("/Windows/a.cab")
+        PutOnDevice("/Windows/b.cab")
         Dim starts As Integer = AutorunStarts()
         RunMain(Sub()
                     CheckAll.PerformClick()
@@ -195,14 +195,14 @@ Public Class Module1Tests
                     unCheckAll.PerformClick()
                     Assert.All(listview1.Items.Cast(Of ListViewItem), Sub(i) Assert.False(i.Checked))
                     refreshMenu.PerformClick()
-                    Assert.Equal(1, listview1.Items.Cast(Of ListViewItem).Count(Function(i) i.Text = "t8.cab"))
+                    Assert.Equal(1, listview1.Items.Cast(Of ListViewItem).Count(Function(i) i.Text = "a.cab"))
                     ' With no storage card, Select All ticks its red item too.
                     Assert.Same(StorageNotFound, listview1.Items(0))
                     CheckAll.PerformClick()
                     InstallMenu.PerformClick()
                 End Sub)
         WaitForAutorun(starts)
-        Assert.Equal({"CAB: \Windows\t8.cab", "CAB: \Windows\t8b.cab", "HIDE:Disabled", "RST: Reset"},
+        Assert.Equal({"CAB: \Windows\a.cab", "CAB: \Windows\b.cab", "HIDE:Disabled", "RST: Reset"},
                      File.ReadAllLines(configPath).OrderBy(Function(line) line, StringComparer.Ordinal))
     End Sub
 
