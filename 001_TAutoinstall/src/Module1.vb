@@ -373,7 +373,7 @@ Module Module1
         form1.Menu = menu1
     End Sub
 
-    Private Sub MenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles InstallMenu.Click
+    Private Sub InstallMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles InstallMenu.Click
         ' Autorun.exe must sit beside this program. Answering Yes in the else branch does nothing,
         ' leaving the form open so Install can be tried again.
         If IO.File.Exists(appdir & "\Autorun.exe") Then
@@ -462,19 +462,19 @@ Module Module1
         End If
     End Sub
 
-    Private Sub MenuItem4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckAll.Click
+    Private Sub CheckAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckAll.Click
         For Each i As ListViewItem In listview1.Items
             i.Checked = True
         Next
     End Sub
 
-    Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles unCheckAll.Click
+    Private Sub unCheckAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles unCheckAll.Click
         For Each i As ListViewItem In listview1.Items
             i.Checked = False
         Next
     End Sub
 
-    Private Sub MenuItem6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitMenu.Click
+    Private Sub ExitMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitMenu.Click
         Dim feedback As DialogResult = MsgBox("It is recommended that you click 'Install' even if no cabs are selected." & vbNewLine & "Exit anyway?", MsgBoxStyle.YesNo, "Exit?")
         Select Case feedback
             Case DialogResult.Yes
