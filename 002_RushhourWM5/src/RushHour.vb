@@ -1152,7 +1152,7 @@ Public Class RushHour
         g.FillRectangle(New SolidBrush(Color.LightGray), X1, Y1, boxsize, boxsize)
         DrawBox(g, X1, Y1, boxsize, Color.Black)
     End Sub
-    Private Sub form1_Mousedown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
+    Private Sub RushHour_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
         mouse = True
         carNr = -1
         ' A press that no move follows must not replay the last drag in MouseUp.
@@ -1226,13 +1226,13 @@ Public Class RushHour
         End If
     End Sub
 
-    Private Sub form1_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseMove
+    Private Sub RushHour_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseMove
         If e.Button = MouseButtons.None Then Exit Sub
         mouse = True
         ' Leaving the board ends the drag as if the button were released, snapping the car to a
         ' square by the drag of the last move.
         If (e.X > X0 + 6 * boxsize) Or (e.X < X0) Or (e.Y > Y0 + 6 * boxsize) Or (e.Y < Y0) Then
-            form1_MouseUp(sender, e)
+            RushHour_MouseUp(sender, e)
         End If
         dragX = 0
         dragY = 0
@@ -1302,7 +1302,7 @@ Public Class RushHour
         End If
     End Sub
 
-    Private Sub form1_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseUp
+    Private Sub RushHour_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseUp
         Dim SnapX As Integer
         If carNr <> -1 Then
             k = carNr
@@ -1399,7 +1399,7 @@ Public Class RushHour
         End If
     End Function
 
-    Private Sub Form1_Paint(ByVal sender As Object, _
+    Private Sub RushHour_Paint(ByVal sender As Object, _
             ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim fieldX As Integer
         Dim fieldY As Integer
