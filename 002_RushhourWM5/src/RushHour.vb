@@ -1564,7 +1564,7 @@ Public Class RushHour
     Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
         Dim ans As MsgBoxResult
 
-        ans = MsgBox("Deleting all scores!" & Chr(10) & Chr(13) & "Are you sure?", MsgBoxStyle.YesNo)
+        ans = MsgBox("Deleting all scores!" & nl & "Are you sure?", MsgBoxStyle.YesNo)
 
         ' Invalidate only queues the repaint, so the reset and file delete finish before Paint
         ' reads the scores again. Setting the spinners raises ValueChanged when a value changes,
