@@ -551,7 +551,7 @@ Module Module1
                     ' strip padding characters.
                     strinfo = System.Text.Encoding.Unicode.GetString(bytPv, 0, intByteLength)
 
-                    Return strinfo.ToString
+                    Return strinfo
 
                 Else
 
