@@ -492,7 +492,7 @@ Module Module1
     Class MyDevice
         Private Const SPI_GETOEMINFO As Integer = 258
 
-        <DllImport("Coredll", EntryPoint:="SystemParametersInfo")> _
+        <DllImport("coredll", EntryPoint:="SystemParametersInfo")> _
         Private Shared Function SystemParametersInfo(ByVal uiAction As Integer, _
             ByVal uiParam As Integer, ByVal pvParam() As Byte, ByVal fWinIni As Integer) As Boolean
         End Function

@@ -1,6 +1,5 @@
 /* Stand-in for Windows CE's coredll.dll, with only the two functions that TAutoinstall calls.
- * The build compiles it into libcoredll.so beside TAutoinstall.exe; TAutoinstall's App.config maps
- * the DllImports spelled "Coredll" to it as well.
+ * The build compiles it into libcoredll.so beside TAutoinstall.exe.
  * The device's OEM name is taken from the environment variable OEMINFO; with none set the
  * query fails, as it does on a device that has no OEM name. */
 #include <stdint.h>
